@@ -34,12 +34,8 @@ Public Class Harness
         AddIn = Engine.LoadModule("CSaveAsPDF_NET.CSaveAsPDF")
     End Sub
 
-    Public Function AddMail(ByVal name As String, Optional ByVal folder As Outlook.Folder = Nothing) As Outlook.MailItem
-        Return OpenMail(name).Move(If(folder, Inbox))
-    End Function
-
-    Public Function OpenMail(ByVal name As String) As Outlook.MailItem
-        Return Session.OpenSharedItem(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Mails", name))
+    Public Function AddMail(ByVal name As String) As Outlook.MailItem
+        Return Session.OpenSharedItem(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Mails", name)).Move(Inbox)
     End Function
 
     ''' <summary>
@@ -100,5 +96,6 @@ Public Class Harness
     Public Sub Dispose() Implements IDisposable.Dispose
         m_watcher.Dispose()
         Engine.Shutdown()
+        Directory.Delete(SaveRoot, True)
     End Sub
 End Class

@@ -60,8 +60,10 @@ Public Class JobTests
     Public Sub J4_InspectorButtonIsAddedForSentMailAndMeetingsOnly()
         For Each mail In {"Other/draft.eml", "report.eml", "Other/meeting.eml"}
             Using h As New Harness
-                h.Engine.OpenInspector(New Outlook.Inspector With {.CurrentItem = h.OpenMail(mail)})
-                Assert.Equal(mail <> "Other/draft.eml", h.Engine.ClickInspectorButton() <> -1)
+                h.OpenExplorer()
+                h.Engine.OpenInspector(New Outlook.Inspector With {.CurrentItem = h.AddMail(mail)})
+                Assert.Equal(If(mail = "Other/draft.eml", -1, 1), h.Engine.ClickInspectorButton())
+                Assert.Empty(h.Dialogs)
             End Using
         Next
     End Sub
