@@ -78,19 +78,25 @@ Public Class Harness
         End Using
     End Function
 
+    ' Runs on a timer thread: a form list that changes meanwhile, or a box whose window is not made yet,
+    ' is left for the next tick.
     Private Sub AnswerModalBox(ByVal state As Object)
-        Dim forms As List(Of Form) = Application.OpenForms.Cast(Of Form)().ToList()
-        For Each box In forms.Where(Function(f) f.Modal AndAlso m_answered.Add(f))
-            box.BeginInvoke(Sub()
-                                For Each form In forms
-                                    Dialogs.Add(form.Text & ": " & String.Join(" | ", form.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
-                                Next
-                                For Each check In box.Controls.OfType(Of CheckBox)()
-                                    check.Checked = True
-                                Next
-                                box.DialogResult = DialogResult.OK
-                            End Sub)
-        Next
+        Try
+            Dim forms As List(Of Form) = Application.OpenForms.Cast(Of Form)().ToList()
+            For Each box In forms.Where(Function(f) f.Modal AndAlso f.IsHandleCreated AndAlso Not m_answered.Contains(f))
+                box.BeginInvoke(Sub()
+                                    For Each form In forms
+                                        Dialogs.Add(form.Text & ": " & String.Join(" | ", form.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
+                                    Next
+                                    For Each check In box.Controls.OfType(Of CheckBox)()
+                                        check.Checked = True
+                                    Next
+                                    box.DialogResult = DialogResult.OK
+                                End Sub)
+                m_answered.Add(box)
+            Next
+        Catch ex As InvalidOperationException
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
