@@ -49,8 +49,8 @@ On Error GoTo errHandler
         Dim printCategory As String
         Dim itemType As String
 
-        ' Marks the module busy in the engine queue. Both the normal end and the error handler
-        ' post Ready again.
+        ' Marks the module busy in the engine queue. The normal end, the cancel returns and the
+        ' error handler post Ready again.
         Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Busy")
         ' Step markers 4 to 22 belong to the open-message path and 200 to 222 to the selection
         ' path, so the value in an error message tells both the path and the step.
@@ -91,11 +91,6 @@ On Error GoTo errHandler
                         targetString = prevSelectedSaveFolder & targetString
 
                         targetString = SaveAsPrompt(targetString)
-                        ' SaveEmailAsPDF below is given only the message, so the chosen folder and
-                        ' file name are kept in settings. The folder is stored through
-                        ' YSUtil_FixPath and becomes the starting folder of the next prompt.
-                        SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFolder", CYSUtil.YSUtil_FixPath(Path.GetDirectoryName(targetString)))
-                        SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFilename", Path.GetFileName(targetString))
                         If targetString = "" Then
                             WriteToLog("Inspector ButtonAction", "User selected to cancel the PDF while choosing folder where to save")
                             msg = Nothing
@@ -104,8 +99,14 @@ On Error GoTo errHandler
                             olExp = Nothing
                             olApp = Nothing
                             ' A cancel ends the run with 0 before anything is saved.
+                            Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
                             Return functionReturnValue
                         End If
+                        ' SaveEmailAsPDF below is given only the message, so the chosen folder and
+                        ' file name are kept in settings. The folder is stored through
+                        ' YSUtil_FixPath and becomes the starting folder of the next prompt.
+                        SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFolder", CYSUtil.YSUtil_FixPath(Path.GetDirectoryName(targetString)))
+                        SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFilename", Path.GetFileName(targetString))
                     Else
                         ' Cleared so a folder chosen on an earlier run does not linger in the
                         ' setting when the save prompt is off.
@@ -133,6 +134,7 @@ On Error GoTo errHandler
                             olSel = Nothing
                             olExp = Nothing
                             olApp = Nothing
+                            Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
                             Return functionReturnValue
                         End If
                     Else
@@ -348,8 +350,6 @@ On Error GoTo errHandler
 
                             targetString = prevSelectedSaveFolder & targetString
                             targetString = SaveAsPrompt(targetString)
-                            SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFolder", CYSUtil.YSUtil_FixPath(Path.GetDirectoryName(targetString)))
-                            SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFilename", Path.GetFileName(targetString))
                             ' Cancelling any dialog ends the whole run with 0. Messages already
                             ' handled keep their results, and the rest are left untouched.
                             If targetString = "" Then
@@ -359,8 +359,13 @@ On Error GoTo errHandler
                                 olSel = Nothing
                                 olExp = Nothing
                                 olApp = Nothing
+                                Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
+                                m_frmProgress.Close()
+                                m_frmProgress = Nothing
                                 Return functionReturnValue
                             End If
+                            SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFolder", CYSUtil.YSUtil_FixPath(Path.GetDirectoryName(targetString)))
+                            SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFilename", Path.GetFileName(targetString))
 
                         Else
                             SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFolder", "")
@@ -388,6 +393,9 @@ On Error GoTo errHandler
                                 olSel = Nothing
                                 olExp = Nothing
                                 olApp = Nothing
+                                Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
+                                m_frmProgress.Close()
+                                m_frmProgress = Nothing
                                 Return functionReturnValue
                             End If
                         Else

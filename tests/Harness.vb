@@ -21,6 +21,10 @@ Public Class Harness
     Public ReadOnly SaveRoot As String = Path.Combine(Path.GetTempPath(), "SaveAsPDF.Tests", Guid.NewGuid().ToString("N"))
     ' The title and texts of every modal box and of every form open beside it.
     Public ReadOnly Dialogs As New List(Of String)
+    ' The answers to the next save dialogs: the file to save as, or Nothing to cancel. Any other box,
+    ' and a save dialog with no answer left, is answered with OK.
+    Public ReadOnly SaveAnswers As New Queue(Of String)
+    Public Shared ReadOnly LogFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ElnetoSoftware", "SaveAsPDF.log")
     Private ReadOnly m_watcher As Threading.Timer
     Private ReadOnly m_answered As New HashSet(Of Form)
 
@@ -91,7 +95,16 @@ Public Class Harness
                                     For Each check In box.Controls.OfType(Of CheckBox)()
                                         check.Checked = True
                                     Next
-                                    box.DialogResult = DialogResult.OK
+                                    Dim saveButton As Button = box.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Save")
+                                    If saveButton Is Nothing OrElse SaveAnswers.Count = 0 Then
+                                        box.DialogResult = DialogResult.OK
+                                    ElseIf SaveAnswers.Peek() Is Nothing Then
+                                        SaveAnswers.Dequeue()
+                                        box.DialogResult = DialogResult.Cancel
+                                    Else
+                                        box.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = SaveAnswers.Dequeue()
+                                        saveButton.PerformClick()
+                                    End If
                                 End Sub)
                 m_answered.Add(box)
             Next

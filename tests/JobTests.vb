@@ -132,12 +132,11 @@ Public Class JobTests
     <Fact>
     Public Sub J9_ShutdownLogsTheStopAndReleasesTheEngine()
         Using h As New Harness
-            Dim logFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ElnetoSoftware", "SaveAsPDF.log")
-            Dim before As Integer = If(File.Exists(logFile), File.ReadAllLines(logFile).Length, 0)
+            Dim before As Integer = If(File.Exists(Harness.LogFile), File.ReadAllLines(Harness.LogFile).Length, 0)
 
             Assert.Equal(0, h.AddIn.YSShutdown())
 
-            Assert.EndsWith("SaveAsPDF.Shutdown: SaveAsPDF is stopping", File.ReadAllLines(logFile).Skip(before).Single())
+            Assert.EndsWith("SaveAsPDF.Shutdown: SaveAsPDF is stopping", File.ReadAllLines(Harness.LogFile).Skip(before).Single())
             Assert.ThrowsAny(Of NullReferenceException)(Function() h.AddIn.YSButtonAction(1, False))
             Assert.Empty(h.Dialogs)
         End Using

@@ -131,6 +131,46 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub CancelledSavePromptEndsTheRunWithNoBoxAndLeavesTheRestUntouched()
+        Using h As New Harness
+            h.AddMail("invoice.eml")
+            Dim report As Outlook.MailItem = h.AddMail("report.eml")
+            h.OpenExplorer("PromptToSave", "1", "AutomaticRename", "0")
+            Dim chosen As String = Path.Combine(h.SaveRoot, "chosen.pdf")
+            h.SaveAnswers.Enqueue(chosen)
+            h.SaveAnswers.Enqueue(Nothing)
+            Dim before As Integer = If(File.Exists(Harness.LogFile), File.ReadAllLines(Harness.LogFile).Length, 0)
+
+            Assert.Equal(0, h.Engine.ClickExplorerButton())
+
+            Assert.Equal({chosen}, Directory.GetFiles(h.SaveRoot, "*.pdf", SearchOption.AllDirectories))
+            Assert.Contains("Subject: Weekly report: week 10", Harness.PdfText(chosen))
+            Assert.Contains(File.ReadAllLines(Harness.LogFile).Skip(before), Function(l) l.EndsWith("ButtonAction: User selected to cancel the PDF while choosing folder where to save"))
+            Assert.DoesNotContain(h.Dialogs, Function(d) d.StartsWith("SaveAsPDF.ButtonAction"))
+            Assert.Equal("SaveAsPDF; Status:Ready", h.QueueLines().Last())
+            Assert.Empty(Application.OpenForms)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MailArrivingAfterAPromptedSaveIsSavedUnderSavePath()
+        Using h As New Harness
+            h.AddMail("invoice.eml")
+            h.OpenExplorerInAutomaticMode("PromptToSave", "1", "AutomaticRename", "0", "IncludeMailboxName", "0")
+            Dim chosen As String = Path.Combine(h.SaveRoot, "chosen", "invoice copy.pdf")
+            Directory.CreateDirectory(Path.GetDirectoryName(chosen))
+            h.SaveAnswers.Enqueue(chosen)
+            Assert.Equal(1, h.Engine.ClickExplorerButton())
+            Dim promptedPdf As Byte() = File.ReadAllBytes(chosen)
+
+            h.AddMail("report.eml")
+
+            Assert.Equal(promptedPdf, File.ReadAllBytes(chosen))
+            Assert.Contains("Subject: Weekly report: week 10", Harness.PdfText(Path.Combine(h.SaveRoot, "Weekly report- week 10.pdf")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AttachmentsGoToTheirFolderOrElseBesideThePdf()
         Using h As New Harness
             Dim attachments As String = Path.Combine(h.SaveRoot, "attachments")

@@ -41,9 +41,14 @@ Namespace SaveAsPDFShared
             Dim appTitle As String = CYSUtil.YSUtil_GetAppTitle()
             Dim textFile As String = Path.GetTempFileName()
             Try
-                ' The save prompt leaves the chosen folder and file name in the settings.
-                Dim folder As String = GetSetting(appTitle, m_section, "UserSelectedSaveFolder", "")
-                Dim fileName As String = GetSetting(appTitle, m_section, "UserSelectedSaveFilename", "")
+                ' The save prompts leave the chosen folders and file name in the settings; they are
+                ' taken only for the save that the button prompted for (m_promptToSave and
+                ' m_promptToSaveAttachments, set right before it), so a later automatic save does not.
+                Dim folder As String = If(m_promptToSave, GetSetting(appTitle, m_section, "UserSelectedSaveFolder", ""), "")
+                Dim fileName As String = If(m_promptToSave, GetSetting(appTitle, m_section, "UserSelectedSaveFilename", ""), "")
+                Dim attachmentsFolder As String = If(m_promptToSaveAttachments, GetSetting(appTitle, m_section, "UserSelectedSaveFolderAttachements", ""), "")
+                m_promptToSave = 0
+                m_promptToSaveAttachments = 0
                 If folder = "" Then
                     folder = GetSetting(appTitle, m_section, m_prefSavePath, "")
                     ' "\\Mailbox - Name\Inbox\Sub": the mailbox, then its folders.
@@ -70,7 +75,6 @@ Namespace SaveAsPDFShared
 
                 Dim saveAttachmentsWanted As Integer = GetSetting(appTitle, m_section, m_prefSaveAttachmentsWanted, "0")
                 If saveAttachmentsWanted Then
-                    Dim attachmentsFolder As String = GetSetting(appTitle, m_section, "UserSelectedSaveFolderAttachements", "")
                     If attachmentsFolder = "" Then attachmentsFolder = GetSetting(appTitle, m_section, m_prefAttachmentsSavePath, "")
                     If attachmentsFolder = "" Then attachmentsFolder = folder
                     Directory.CreateDirectory(attachmentsFolder)
