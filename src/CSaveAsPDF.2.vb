@@ -52,9 +52,6 @@ Partial Public Class CSaveAsPDF
 		If sOldVersion = "" Or _
 				sOldVersion <> sNewVersion Then
 
-			SaveSetting(YSUtil_GetAppTitle, m_section, _
-					"SAPDFVersion", Me.Version)
-
 			bRestoreDefaults = True
 
 		End If
@@ -1687,9 +1684,9 @@ Partial Public Class CSaveAsPDF
 						"<received date> - <subject>")
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"AutomaticRenameDateTimeFormat", _
-						"dd-mmm-yyyy-HH-mm")
+						"dd-MMM-yyyy-HH-mm")
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"DateFormat", "dd-mmm-yyyy")
+						"DateFormat", "dd-MMM-yyyy")
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"TimeFormat", "HH-mm")
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -1971,6 +1968,10 @@ Partial Public Class CSaveAsPDF
 				objOlApp = Nothing
 
 			End If
+
+			' Stored once the defaults are written, so a start that fails on the way tries again.
+			SaveSetting(YSUtil_GetAppTitle, m_section, _
+					"SAPDFVersion", Me.Version)
 
 		End If
 

@@ -18,7 +18,7 @@ Partial Public Class CSaveAsPDF
 PROC_EXIT:
         Exit Function
 PROC_ERR:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SaveAsPDF.SendMessage")
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SaveAsPDF.SendMessage")
     End Function
 
     Function YSExplorerOpen(ByVal explorer As Microsoft.Office.Interop.Outlook.Explorer) As Int32 Implements IModuleAPI.YSExplorerOpen
@@ -77,7 +77,7 @@ PROC_ERR:
 PROC_EXIT:
         Exit Sub
 PROC_ERR:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "SaveAsPDF.CheckFolders")
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SaveAsPDF.CheckFolders")
     End Sub
 
     Function YSExplorerClose(ByVal explorer As Outlook.Explorer) As Int32 Implements IModuleAPI.YSExplorerClose
@@ -121,7 +121,7 @@ PROC_EXIT:
         Exit Function
 
 PROC_ERR:
-        YSUtil_MsgBox("Error occurred at line " & lineNumber & ".  Reason: " & Err.Description, MsgBoxResult.Ok, "SaveAsPDF.YSInspectorOpen")
+        YSUtil_MsgBox("Error occurred at line " & lineNumber & ".  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SaveAsPDF.YSInspectorOpen")
     End Function
 
     Function YSInspectorClose(ByVal inspector As Outlook.Inspector) As Int32 Implements IModuleAPI.YSInspectorClose

@@ -100,6 +100,7 @@ On Error GoTo errHandler
                             olApp = Nothing
                             ' A cancel ends the run with 0 before anything is saved.
                             Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
+                            m_saveManager.Dispose()
                             Return functionReturnValue
                         End If
                         ' SaveEmailAsPDF below is given only the message, so the chosen folder and
@@ -135,6 +136,7 @@ On Error GoTo errHandler
                             olExp = Nothing
                             olApp = Nothing
                             Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
+                            m_saveManager.Dispose()
                             Return functionReturnValue
                         End If
                     Else
@@ -169,17 +171,15 @@ On Error GoTo errHandler
                         If printCategory <> "" Then
                             If printCategory <> "(none)" Then
                                 'Already has a category, need to check if it already has the correct category
-                                If msg.Categories IsNot Nothing Then
-                                    ' Categories is one delimited string, so Contains is a
-                                    ' substring test. With a category of "Print", a message
-                                    ' already tagged "Printed" counts as having it and is left
-                                    ' unchanged.
-                                    If msg.Categories.Contains(printCategory) Then
+                                If msg.Categories <> "" Then
+                                    ' Categories is one comma-delimited string, so it is split
+                                    ' and each name compared whole: "Printed" is not "Print".
+                                    If msg.Categories.Split(","c).Select(Function(c) c.Trim()).Contains(printCategory) Then
                                         WriteToLog("YSItemEvent", "Category found : " & printCategory)
                                     Else
-                                        ' Assigning Categories replaces the whole list, so any
-                                        ' category the message already had is dropped.
-                                        msg.Categories = printCategory
+                                        ' Added to the list, so the categories the message already
+                                        ' had are kept.
+                                        msg.Categories = msg.Categories & ", " & printCategory
                                         msg.Save()
                                     End If
                                 Else
@@ -267,14 +267,15 @@ On Error GoTo errHandler
                                 End If
                                 printCategory = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PrintSuccessCategory", "(none)")
                                 WriteToLog("YSItemEvent", "MarkEmailCategoryValue: " & printCategory)
-                                If printCategory <> "" Then
+                                ' A deleted message can no longer take a category.
+                                If printCategory <> "" AndAlso postProcessResult <> 2 Then
                                     If printCategory <> "(none)" Then
                                         'Already has a category, need to check if it already has the correct category
-                                        If msg.Categories IsNot Nothing Then
-                                            If msg.Categories.Contains(printCategory) Then
+                                        If msg.Categories <> "" Then
+                                            If msg.Categories.Split(","c).Select(Function(c) c.Trim()).Contains(printCategory) Then
                                                 WriteToLog("YSItemEvent", "Category found : " & printCategory)
                                             Else
-                                                msg.Categories = printCategory
+                                                msg.Categories = msg.Categories & ", " & printCategory
                                                 msg.Save()
                                             End If
                                         Else
@@ -362,6 +363,7 @@ On Error GoTo errHandler
                                 Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
                                 m_frmProgress.Close()
                                 m_frmProgress = Nothing
+                                m_saveManager.Dispose()
                                 Return functionReturnValue
                             End If
                             SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFolder", CYSUtil.YSUtil_FixPath(Path.GetDirectoryName(targetString)))
@@ -396,6 +398,7 @@ On Error GoTo errHandler
                                 Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
                                 m_frmProgress.Close()
                                 m_frmProgress = Nothing
+                                m_saveManager.Dispose()
                                 Return functionReturnValue
                             End If
                         Else
@@ -413,12 +416,12 @@ On Error GoTo errHandler
                             If printCategory <> "" Then
                                 If printCategory <> "(none)" Then
                                     'Already has a category, need to check if it already has the correct category
-                                    If msg.Categories IsNot Nothing Then
+                                    If msg.Categories <> "" Then
 
-                                        If msg.Categories.Contains(printCategory) Then
+                                        If msg.Categories.Split(","c).Select(Function(c) c.Trim()).Contains(printCategory) Then
                                             WriteToLog("YSItemEvent", "Category found : " & printCategory)
                                         Else
-                                            msg.Categories = printCategory
+                                            msg.Categories = msg.Categories & ", " & printCategory
                                             msg.Save()
                                         End If
                                     Else
@@ -494,14 +497,14 @@ On Error GoTo errHandler
                                     End If
                                     printCategory = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PrintSuccessCategory", "(none)")
                                     WriteToLog("YSItemEvent", "MarkEmailCategoryValue: " & printCategory)
-                                    If printCategory <> "" Then
+                                    If printCategory <> "" AndAlso postProcessResult <> 2 Then
                                         If printCategory <> "(none)" Then
                                             'Already has a category, need to check if it already has the correct category
-                                            If msg.Categories IsNot Nothing Then
-                                                If msg.Categories.Contains(printCategory) Then
+                                            If msg.Categories <> "" Then
+                                                If msg.Categories.Split(","c).Select(Function(c) c.Trim()).Contains(printCategory) Then
                                                     WriteToLog("YSItemEvent", "Category found : " & printCategory)
                                                 Else
-                                                    msg.Categories = printCategory
+                                                    msg.Categories = msg.Categories & ", " & printCategory
                                                     msg.Save()
                                                 End If
                                             Else
@@ -544,9 +547,12 @@ errHandler:
 
         'set status to ready here because we had an error
         Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
+        ' A failed delete clears the flag it set, and the save manager quits its Word.
+        If postProcessResult = 2 AndAlso (analysisType = 22 OrElse analysisType = 220) Then SaveSetting(CYSUtil.YSUtil_GetAppTitle(), CYSUtil.YSUtil_GetAppTitle(), "YPTemporarilyDisabled", False)
+        If m_saveManager IsNot Nothing Then m_saveManager.Dispose()
 
         ' Despite the wording, the number shown is the analysisType step marker.
-        CYSUtil.YSUtil_MsgBox("Error occurred at line " & analysisType & ".  Reason: " & Err.Description, MsgBoxResult.Ok, "SaveAsPDF.ButtonAction")
+        CYSUtil.YSUtil_MsgBox("Error occurred at line " & analysisType & ".  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SaveAsPDF.ButtonAction")
 
         ' Closes the progress form if either path had created it.
         If m_frmProgress IsNot Nothing Then m_frmProgress.Close()

@@ -97,13 +97,12 @@ Partial Public Class CSaveAsPDF
                         WriteToLog("YSItemEvent", "MarkEmailCategoryValue: " & failurePrintCategory)
                         If failurePrintCategory <> "" Then
                             If failurePrintCategory <> "(none)" Then
-                                If Not mailitem.Categories Is Nothing Then
-                                    If mailitem.Categories.Contains(failurePrintCategory) Then
+                                If mailitem.Categories <> "" Then
+                                    If mailitem.Categories.Split(","c).Select(Function(c) c.Trim()).Contains(failurePrintCategory) Then
                                         WriteToLog("YSItemEvent", "Category found : " & failurePrintCategory)
                                     Else
-                                        ' Assignment replaces every category already on the mail
-                                        ' with this one.
-                                        mailitem.Categories = failurePrintCategory
+                                        ' Added to the categories already on the mail.
+                                        mailitem.Categories = mailitem.Categories & ", " & failurePrintCategory
                                         mailitem.Save()
                                     End If
                                 Else
@@ -173,13 +172,14 @@ Partial Public Class CSaveAsPDF
                             Dim successPrintCategory = GetSetting(YSUtil_GetAppTitle, m_section, "PrintSuccessCategory", "(none)")
 
                             WriteToLog("YSItemEvent", "MarkEmailCategoryValue: " & successPrintCategory)
-                            If successPrintCategory <> "" Then
+                            ' A deleted mail can no longer take a category.
+                            If successPrintCategory <> "" AndAlso optiepostproc <> 2 Then
                                 If successPrintCategory <> "(none)" Then
-                                    If Not mailitem.Categories Is Nothing Then
-                                        If mailitem.Categories.Contains(successPrintCategory) Then
+                                    If mailitem.Categories <> "" Then
+                                        If mailitem.Categories.Split(","c).Select(Function(c) c.Trim()).Contains(successPrintCategory) Then
                                             WriteToLog("YSItemEvent", "Category found : " & successPrintCategory)
                                         Else
-                                            mailitem.Categories = successPrintCategory
+                                            mailitem.Categories = mailitem.Categories & ", " & successPrintCategory
                                             mailitem.Save()
                                         End If
                                     Else
@@ -217,6 +217,9 @@ EH:
         ' function returns 0.
         m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Error; " & YSDocId.ToString() & "; Error " & Err.Description)
         m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
+        ' A failed delete (step 16) clears the flag it set, and the save manager quits its Word.
+        If workingOnLine = 16 Then SaveSetting(YSUtil_GetAppTitle, YSUtil_GetAppTitle, "YPTemporarilyDisabled", False)
+        If saveM IsNot Nothing Then saveM.Dispose()
 
         codeStack = "Error occurred at line " & workingOnLine & ".  Reason:" & Err.Description
         YSUtil_MsgBox(codeStack, MsgBoxStyle.OkOnly, "SaveAsPDF.YSItemEvent")
@@ -265,7 +268,7 @@ EH:
         Exit Sub
 EH:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description,
-                       MsgBoxResult.Ok, "SaveAsPDF.saveManager.Progress")
+                       MsgBoxStyle.OkOnly, "SaveAsPDF.saveManager.Progress")
     End Sub
 
 #Region "SaveAs Prompt"
@@ -336,7 +339,7 @@ EH:
             m_WordSetting.wordAppOptionsCheckGrammarAsYouType = GetUserSettings.WordOptions.wordAppOptionsCheckGrammarAsYouType
             m_WordSetting.wordAppOptionsCheckGrammarWithSpelling = GetUserSettings.WordOptions.wordAppOptionsCheckGrammarWithSpelling
         Catch ex As Exception
-            YSUtil_MsgBox("Error occurred.  Reason: " & ex.Message, MsgBoxResult.Ok, "SaveAsPDF.DoPDFWork_1")
+            YSUtil_MsgBox("Error occurred.  Reason: " & ex.Message, MsgBoxStyle.OkOnly, "SaveAsPDF.DoPDFWork_1")
         End Try
     End Sub
 
@@ -374,7 +377,7 @@ Public Class WordSettting
                     WordOptions.wordAppOptionsCheckGrammarWithSpelling = apTmp.Options.CheckGrammarWithSpelling
                 Catch ex As Exception
                     YSUtil_MsgBox("Error occurred at " & workingOnLine & ".  Reason: " & ex.Message,
-                           MsgBoxResult.Ok, "SaveAsPDF.GetUserWordSettings")
+                           MsgBoxStyle.OkOnly, "SaveAsPDF.GetUserWordSettings")
                 End Try
                 GetUserWordSettings = True
             Catch ex As Exception
@@ -384,7 +387,7 @@ Public Class WordSettting
                     System.GC.Collect(System.GC.MaxGeneration)
                 End If
                 YSUtil_MsgBox("Error occurred at " & workingOnLine & ".  Reason: " & ex.Message,
-                       MsgBoxResult.Ok, "SaveAsPDF.GetUserWordSettings")
+                       MsgBoxStyle.OkOnly, "SaveAsPDF.GetUserWordSettings")
                 MyCount += 1
             End Try
         End While
@@ -397,7 +400,7 @@ Public Class WordSettting
                 apTmp.Quit(False)
             End If
         Catch ex As Exception
-            YSUtil_MsgBox("Error occurred at line " & workingOnLine & ".  Reason: " & ex.Message, MsgBoxResult.Ok, "SaveAsPDF.CloseWord")
+            YSUtil_MsgBox("Error occurred at line " & workingOnLine & ".  Reason: " & ex.Message, MsgBoxStyle.OkOnly, "SaveAsPDF.CloseWord")
         End Try
         workingOnLine = 40
         Try
@@ -406,9 +409,10 @@ Public Class WordSettting
             apTmp = Nothing
             workingOnLine = 50
             System.GC.Collect()
-            GetUserWordSettings = True
+            ' True only when one of the attempts above read the settings.
+            GetUserWordSettings = MyCount < 10
         Catch ex As Exception
-            YSUtil_MsgBox("Error occurred at line " & workingOnLine & ".  Reason: " & ex.Message, MsgBoxResult.Ok, "SaveAsPDF.CloseWord")
+            YSUtil_MsgBox("Error occurred at line " & workingOnLine & ".  Reason: " & ex.Message, MsgBoxStyle.OkOnly, "SaveAsPDF.CloseWord")
             GetUserWordSettings = False
         End Try
     End Function

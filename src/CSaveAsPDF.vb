@@ -100,7 +100,7 @@ errHandler:
         Exit Function
 
 errHandler:
-        YSUtil_MsgBox("Error ocurred during shutdown.  Reason: " & Err.Description, MsgBoxResult.Ok, "SaveAsPDF.YSShutdown")
+        YSUtil_MsgBox("Error ocurred during shutdown.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SaveAsPDF.YSShutdown")
 
     End Function
 End Class

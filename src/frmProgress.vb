@@ -26,7 +26,7 @@ Friend Class frmProgress
 errorHandler:
         Dim errorMessage As String
         errorMessage = "Error occurred loading form.  Reason: " + Err.Description
-        CYSUtil.YSUtil_MsgBox(errorMessage, MsgBoxResult.Ok, "SaveAsPDF.frmProgress.Load")
+        CYSUtil.YSUtil_MsgBox(errorMessage, MsgBoxStyle.OkOnly, "SaveAsPDF.frmProgress.Load")
 
     End Sub
 

@@ -237,13 +237,18 @@ Namespace Microsoft.Office.Interop.Outlook
         ' The folder that holds the item; Nothing once it is deleted or before it is filed.
         Public Property Parent As MAPIFolder
 
-        ' The in-memory store keeps every change at once, so there is nothing left to write.
+        Private m_deleted As Boolean
+
+        ' The in-memory store keeps every change at once, so there is nothing left to write; as in
+        ' Outlook, a deleted item can no longer be saved.
         Public Sub Save()
+            If m_deleted Then Throw New COMException("The item has been moved or deleted.")
         End Sub
 
         Public Sub Delete()
             If Parent IsNot Nothing Then Parent.Items.Remove(Me)
             Parent = Nothing
+            m_deleted = True
         End Sub
 
         Public Function Move(ByVal destFldr As MAPIFolder) As Object

@@ -105,6 +105,12 @@ Public Class JobTests
             Dim saved As String() = Directory.GetFiles(h.SaveRoot, "*.pdf", SearchOption.AllDirectories)
             Assert.Equal("Weekly report- week 10.pdf", Path.GetFileName(saved.Single()))
             Assert.Contains("All systems ran fine this week.", Harness.PdfText(saved.Single()))
+
+            ' A mail deleted after its save takes no success category, and the run ends well.
+            h.SetSettings("PostProcess", "2", "PrintSuccessCategory", "Saved")
+            Assert.Equal(1, h.Engine.ClickInspectorButton())
+            Assert.Null(report.Parent)
+            Assert.Null(report.Categories)
             Assert.Empty(h.Dialogs)
         End Using
     End Sub
@@ -119,6 +125,14 @@ Public Class JobTests
             Assert.Equal({"SaveAsPDF; Status:Processing; " & docId, "SaveAsPDF; Status:Busy", "SaveAsPDF; Status:Done; " & docId & "; Complete", "SaveAsPDF; Status:Ready"}, h.QueueLines())
             Assert.False(mail.UnRead)
             Assert.Contains("Subject: Weekly report: week 10", Harness.PdfText(Directory.GetFiles(h.SaveRoot, "*.pdf", SearchOption.AllDirectories).Single()))
+
+            ' A mail deleted after its save takes no success category and is reported Done.
+            h.SetSettings("PostProcess", "2", "PrintSuccessCategory", "Saved")
+            Dim invoice As Outlook.MailItem = h.AddMail("invoice.eml")
+            Assert.Null(invoice.Parent)
+            Assert.Equal("Archive, Paid", invoice.Categories)
+            Assert.EndsWith("; Complete", h.QueueLines()(h.QueueLines().Count - 2))
+            Assert.Empty(h.Dialogs)
         End Using
     End Sub
 

@@ -74,24 +74,27 @@ Public Class RuleTests
         For Each postProcess In {"0", "1", "2"}
             Using h As New Harness
                 Dim mail As Outlook.MailItem = h.AddMail("report.eml")
-                h.OpenExplorer("PostProcess", postProcess)
+                h.OpenExplorer("PostProcess", postProcess, "PrintSuccessCategory", "Saved")
                 h.Engine.ClickExplorerButton()
                 Assert.Equal(postProcess <> "0", mail.UnRead)
                 Assert.Equal(postProcess = "2", mail.Parent Is Nothing)
                 Assert.Equal(postProcess <> "2", h.Inbox.Items.Count = 1)
+                ' A deleted mail takes no category.
+                Assert.Equal(If(postProcess = "2", Nothing, "Saved"), mail.Categories)
+                Assert.Empty(h.Dialogs)
             End Using
         Next
     End Sub
 
     <Fact>
-    Public Sub SuccessCategoryIsKeptWhenPresentAndOtherwiseReplacesTheCategories()
+    Public Sub SuccessCategoryIsKeptWhenPresentAndOtherwiseAddedToTheCategories()
         For Each category In {"Paid", "Saved"}
             Using h As New Harness
                 Dim invoice As Outlook.MailItem = h.AddMail("invoice.eml")
                 Dim report As Outlook.MailItem = h.AddMail("report.eml")
                 h.OpenExplorer("PrintSuccessCategory", category)
                 h.Engine.ClickExplorerButton()
-                Assert.Equal(If(category = "Paid", "Archive, Paid", category), invoice.Categories)
+                Assert.Equal(If(category = "Paid", "Archive, Paid", "Archive, Paid, " & category), invoice.Categories)
                 Assert.Equal(category, report.Categories)
             End Using
         Next

@@ -132,9 +132,10 @@ Module GlobalShared
             result = Replace(result, c, replacementChar, 1, -1, CompareMethod.Binary)
         Next
 
-        'now remove consecutive backslashes
+        'now remove consecutive backslashes, but past the first character, so that a network
+        'share's leading \\ stays
 
-        result = result.Replace("\\", "\")
+        result = Left(result, 1) & Mid(result, 2).Replace("\\", "\")
 
         If removeColon Then
             ' Writes the colon back over its replacement; this lines up only while every
@@ -243,7 +244,7 @@ Module GlobalShared
 
 errorHandler:
         errorMessage = "Error occurred. lastLineNumber = " & lastLineNumber & " Reason: " & Err.Description
-        CYSUtil.YSUtil_MsgBox(errorMessage, MsgBoxResult.Ok, "SaveAsPDF.ExecuteProgram")
+        CYSUtil.YSUtil_MsgBox(errorMessage, MsgBoxStyle.OkOnly, "SaveAsPDF.ExecuteProgram")
 
     End Function
 
@@ -266,7 +267,7 @@ errorHandler:
 
         Catch ex As Exception
             errorMessage = "Error occurred. lastLineNumber = " & lastLineNumber & " Reason: " & Err.Description
-            CYSUtil.YSUtil_MsgBox(errorMessage, MsgBoxResult.Ok, "SaveAsPDF.ExecuteProgram")
+            CYSUtil.YSUtil_MsgBox(errorMessage, MsgBoxStyle.OkOnly, "SaveAsPDF.ExecuteProgram")
             Return False
         End Try
         Return True
@@ -286,7 +287,7 @@ errorHandler:
             My.Computer.FileSystem.MoveFile(source, destination)
         Catch ex As Exception
             errorMessage = "Error occurred. lastLineNumber = " & lastLineNumber & " Reason: " & Err.Description
-            CYSUtil.YSUtil_MsgBox(errorMessage, MsgBoxResult.Ok, "SaveAsPDF.ExecuteProgram")
+            CYSUtil.YSUtil_MsgBox(errorMessage, MsgBoxStyle.OkOnly, "SaveAsPDF.ExecuteProgram")
             Return False
         End Try
 
