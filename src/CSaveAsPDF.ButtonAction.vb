@@ -67,12 +67,12 @@ On Error GoTo errHandler
             analysisType = 4
             exceptionFolder = GetExceptionFolder()
             olApp = Me.m_engine.olApp
-            olWin = DirectCast(olApp, Outlook._Application).ActiveInspector
-            itemType = ElnetoShared.CYSUtil.OutlookTypeName(DirectCast(olWin, Outlook._Inspector).CurrentItem)
+            olWin = olApp.ActiveInspector
+            itemType = ElnetoShared.CYSUtil.OutlookTypeName(olWin.CurrentItem)
             ' Only mail items are processed; anything else is logged and skipped.
             Select Case itemType
                 Case "MailItem"
-                    msg = DirectCast(olWin, Outlook._Inspector).CurrentItem
+                    msg = olWin.CurrentItem
                     targetString = ""
                     ' Taken before the save so that post-processing option 1 can put the unread
                     ' flag back if anything between here and there cleared it.
@@ -304,8 +304,8 @@ On Error GoTo errHandler
             analysisType = 200
             exceptionFolder = GetExceptionFolder()
             olApp = Me.m_engine.olApp
-            olExp = DirectCast(olApp, Outlook._Application).ActiveExplorer
-            olSel = DirectCast(olExp, Outlook._Explorer).Selection
+            olExp = olApp.ActiveExplorer
+            olSel = olExp.Selection
 
             m_frmProgress = New frmProgress
             m_frmProgress.ProgressBar1.Minimum = 0
@@ -328,7 +328,7 @@ On Error GoTo errHandler
                 Select Case itemType
 
                     Case "MailItem"
-                        msg = DirectCast(olItem, Outlook.MailItem)
+                        msg = olItem
                         ReadState = msg.UnRead
 
                         WriteToLog("ButtonAction", "Saving email from explorer: " & msg.Subject)

@@ -14,41 +14,23 @@ Namespace Microsoft.Office.Interop.Outlook
         olTXT = 0
     End Enum
 
-    Public Interface _Application
-        ReadOnly Property ActiveExplorer As Explorer
-        ReadOnly Property ActiveInspector As Inspector
-        Function GetNamespace(ByVal type As String) As [NameSpace]
-    End Interface
-
     Public Class Application
-        Implements _Application
-
         Private ReadOnly m_session As New [NameSpace]
 
-        Public Property ActiveExplorer As Explorer Implements _Application.ActiveExplorer
-        Public Property ActiveInspector As Inspector Implements _Application.ActiveInspector
+        Public Property ActiveExplorer As Explorer
+        Public Property ActiveInspector As Inspector
 
-        Public Function GetNamespace(ByVal type As String) As [NameSpace] Implements _Application.GetNamespace
+        Public Function GetNamespace(ByVal type As String) As [NameSpace]
             Return m_session
         End Function
     End Class
 
-    Public Interface _Explorer
-        ReadOnly Property Selection As Selection
-    End Interface
-
     Public Class Explorer
-        Implements _Explorer
-        Public Property Selection As Selection Implements _Explorer.Selection
+        Public Property Selection As Selection
     End Class
 
-    Public Interface _Inspector
-        ReadOnly Property CurrentItem As Object
-    End Interface
-
     Public Class Inspector
-        Implements _Inspector
-        Public Property CurrentItem As Object Implements _Inspector.CurrentItem
+        Public Property CurrentItem As Object
     End Class
 
     ' Outlook's collections count from 1.
