@@ -239,20 +239,20 @@ On Error GoTo errHandler
                             analysisType = 22
                             If saveResult <> "" Then
                                 'Perform Post Processing actions
-                                postProcessResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PostProcess", 1)
-                                If postProcessResult = 0 Then
+                                postProcessResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PostProcess", GlobalShared.m_optPostProcessing_unread)
+                                If postProcessResult = GlobalShared.m_optPostProcessing_read Then
                                     If msg.UnRead Then
                                         msg.UnRead = False
                                         msg.Save()
                                     End If
-                                ElseIf postProcessResult = 1 Then
+                                ElseIf postProcessResult = GlobalShared.m_optPostProcessing_unread Then
                                     If ReadState Then
                                         If Not msg.UnRead Then
                                             msg.UnRead = True
                                             msg.Save()
                                         End If
                                     End If
-                                ElseIf postProcessResult = 2 Then
+                                ElseIf postProcessResult = GlobalShared.m_optPostProcessing_delete Then
                                     ' The flag is written with the application title as both app
                                     ' and section, not under m_section, so code outside this
                                     ' module can read it. It is set only for the span of the
@@ -268,7 +268,7 @@ On Error GoTo errHandler
                                 printCategory = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PrintSuccessCategory", "(none)")
                                 WriteToLog("YSItemEvent", "MarkEmailCategoryValue: " & printCategory)
                                 ' A deleted message can no longer take a category.
-                                If printCategory <> "" AndAlso postProcessResult <> 2 Then
+                                If printCategory <> "" AndAlso postProcessResult <> GlobalShared.m_optPostProcessing_delete Then
                                     If printCategory <> "(none)" Then
                                         'Already has a category, need to check if it already has the correct category
                                         If msg.Categories <> "" Then
@@ -475,20 +475,20 @@ On Error GoTo errHandler
                                 analysisType = 220
                                 If saveResult <> "" Then
                                     'Perform Post Processing actions
-                                    postProcessResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PostProcess", 1)
-                                    If postProcessResult = 0 Then
+                                    postProcessResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PostProcess", GlobalShared.m_optPostProcessing_unread)
+                                    If postProcessResult = GlobalShared.m_optPostProcessing_read Then
                                         If msg.UnRead Then
                                             msg.UnRead = False
                                             msg.Save()
                                         End If
-                                    ElseIf postProcessResult = 1 Then
+                                    ElseIf postProcessResult = GlobalShared.m_optPostProcessing_unread Then
                                         If ReadState Then
                                             If Not msg.UnRead Then
                                                 msg.UnRead = True
                                                 msg.Save()
                                             End If
                                         End If
-                                    ElseIf postProcessResult = 2 Then
+                                    ElseIf postProcessResult = GlobalShared.m_optPostProcessing_delete Then
                                         SaveSetting(CYSUtil.YSUtil_GetAppTitle(), CYSUtil.YSUtil_GetAppTitle(), "YPTemporarilyDisabled", True)
                                         msg.Delete()
                                         System.Windows.Forms.Application.DoEvents()
@@ -497,7 +497,7 @@ On Error GoTo errHandler
                                     End If
                                     printCategory = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PrintSuccessCategory", "(none)")
                                     WriteToLog("YSItemEvent", "MarkEmailCategoryValue: " & printCategory)
-                                    If printCategory <> "" AndAlso postProcessResult <> 2 Then
+                                    If printCategory <> "" AndAlso postProcessResult <> GlobalShared.m_optPostProcessing_delete Then
                                         If printCategory <> "(none)" Then
                                             'Already has a category, need to check if it already has the correct category
                                             If msg.Categories <> "" Then
@@ -548,7 +548,7 @@ errHandler:
         'set status to ready here because we had an error
         Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
         ' A failed delete clears the flag it set, and the save manager quits its Word.
-        If postProcessResult = 2 AndAlso (analysisType = 22 OrElse analysisType = 220) Then SaveSetting(CYSUtil.YSUtil_GetAppTitle(), CYSUtil.YSUtil_GetAppTitle(), "YPTemporarilyDisabled", False)
+        If postProcessResult = GlobalShared.m_optPostProcessing_delete AndAlso (analysisType = 22 OrElse analysisType = 220) Then SaveSetting(CYSUtil.YSUtil_GetAppTitle(), CYSUtil.YSUtil_GetAppTitle(), "YPTemporarilyDisabled", False)
         If m_saveManager IsNot Nothing Then m_saveManager.Dispose()
 
         ' Despite the wording, the number shown is the analysisType step marker.

@@ -1979,7 +1979,7 @@ Partial Public Class CSaveAsPDF
 
 PROC_ERR:
 		YSUtil_MsgBox("Error occurred at line " & dLine & ".  Reason:" & Err.Description, _
-				0, _
+				MsgBoxStyle.OkOnly, _
 				"SaveAsPDF.EnsureDefaultSettings")
 		Err.Clear()
 	End Sub

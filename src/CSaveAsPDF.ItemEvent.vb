@@ -138,21 +138,21 @@ Partial Public Class CSaveAsPDF
                         If pdffilename <> "" Then
                             workingOnLine = 14
                             'Postprocess
-                            optiepostproc = GetSetting(YSUtil_GetAppTitle, m_section, "PostProcess", 1)
-                            If optiepostproc = 0 Then
+                            optiepostproc = GetSetting(YSUtil_GetAppTitle, m_section, "PostProcess", m_optPostProcessing_unread)
+                            If optiepostproc = m_optPostProcessing_read Then
                                 'Unread
                                 If mailitem.UnRead Then
                                     mailitem.UnRead = False
                                     mailitem.Save()
                                 End If
-                            ElseIf optiepostproc = 1 Then
+                            ElseIf optiepostproc = m_optPostProcessing_unread Then
                                 If wasUnread Then
                                     If mailitem.UnRead = False Then
                                         mailitem.UnRead = True
                                         mailitem.Save()
                                     End If
                                 End If
-                            ElseIf optiepostproc = 2 Then
+                            ElseIf optiepostproc = m_optPostProcessing_delete Then
                                 'Delete 
                                 workingOnLine = 16
 
@@ -173,7 +173,7 @@ Partial Public Class CSaveAsPDF
 
                             WriteToLog("YSItemEvent", "MarkEmailCategoryValue: " & successPrintCategory)
                             ' A deleted mail can no longer take a category.
-                            If successPrintCategory <> "" AndAlso optiepostproc <> 2 Then
+                            If successPrintCategory <> "" AndAlso optiepostproc <> m_optPostProcessing_delete Then
                                 If successPrintCategory <> "(none)" Then
                                     If mailitem.Categories <> "" Then
                                         If mailitem.Categories.Split(","c).Select(Function(c) c.Trim()).Contains(successPrintCategory) Then
