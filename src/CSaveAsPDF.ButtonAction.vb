@@ -16,7 +16,7 @@ Partial Public Class CSaveAsPDF
     ''' run finishes, and 0 when the user cancels a prompt or an error occurs.
     ''' </summary>
     Private Function YSButtonAction(ByRef buttonId As Integer, ByRef CancelDefault As Boolean) As Integer Implements IModuleAPI.YSButtonAction
-' Any runtime error jumps to errHandler, which shows the last value of analysisType, so each step
+' Any runtime error jumps to errHandler, which shows the last value of workingOnLine, so each step
 ' updates it before it runs.
 On Error GoTo errHandler
 
@@ -43,7 +43,7 @@ On Error GoTo errHandler
         Dim ReadState As Boolean
         Dim choosefolderresult As String
 
-        Dim analysisType As Integer
+        Dim workingOnLine As Integer
 
         Dim targetString As String
         Dim printCategory As String
@@ -54,7 +54,7 @@ On Error GoTo errHandler
         Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Busy")
         ' Step markers 4 to 22 belong to the open-message path and 200 to 222 to the selection
         ' path, so the value in an error message tells both the path and the step.
-        analysisType = 2
+        workingOnLine = 2
         functionReturnValue = 0
 
         ' A new save manager is created on every click and disposed at the end of the run.
@@ -64,7 +64,7 @@ On Error GoTo errHandler
         ' Only the inspector button is told apart. Any other id is treated as the explorer button.
         If buttonId = m_inspectorButton Then
             'ButtonAction is being called from the inspector instance
-            analysisType = 4
+            workingOnLine = 4
             exceptionFolder = GetExceptionFolder()
             olApp = Me.m_engine.olApp
             olWin = olApp.ActiveInspector
@@ -144,12 +144,12 @@ On Error GoTo errHandler
                         ' when no prompt is shown.
                         SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFolderAttachements", "")
                     End If
-                    analysisType = 6
+                    workingOnLine = 6
                     m_frmProgress = New frmProgress
                     ' Returns the path of the saved file, or "" when the save failed.
                     saveResult = m_saveManager.SaveEmailAsPDF(msg)
                     If saveResult = "" Then 'save failed
-                        analysisType = 8
+                        workingOnLine = 8
                         WriteToLog("Inspector ButtonAction", "Failed to save email from explorer selection: " & msg.Subject)
                         suppressErrorResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "ExceptionSuppressWarningsWanted", "0")
                         If suppressErrorResult = 0 Then
@@ -164,7 +164,7 @@ On Error GoTo errHandler
                                 SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "ExceptionSuppressWarningsWanted", "1")
                             End If
                         End If
-                        analysisType = 10
+                        workingOnLine = 10
                         printCategory = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PrintFailureCategory", "(none)")
                         WriteToLog("YSItemEvent", "MarkEmailCategoryValue: " & printCategory)
                         ' Both "" and the default "(none)" mean no category is applied.
@@ -188,12 +188,12 @@ On Error GoTo errHandler
                                 End If
                             End If
                         End If
-                        analysisType = 12
+                        workingOnLine = 12
                         ' Failed messages go to the exception folder looked up at the start of the
                         ' click.
                         m_saveManager.MoveTheEmail(msg, exceptionFolder)
                     Else
-                        analysisType = 14
+                        workingOnLine = 14
                         ' A returned path with no file behind it takes neither branch: no message
                         ' box, print, post-processing or category.
                         If My.Computer.FileSystem.FileExists(saveResult) Then
@@ -201,7 +201,7 @@ On Error GoTo errHandler
                             ' since it is set only inside that branch.
                             If targetString <> "" Then
                                 'If we are in the prompt to save mode, no need to show a confirmation of the success of the save, they already know
-                                analysisType = 16
+                                workingOnLine = 16
                                 suppressSaveSuccessResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "ExceptionSuppressSuccessWanted", "0")
                                 If suppressSaveSuccessResult = 0 Then
                                     chkState = CheckState.Indeterminate
@@ -223,7 +223,7 @@ On Error GoTo errHandler
                                 WriteToLog("Inspector ButtonAction", "Successfully saved incoming email: " & msg.Subject)
                                 WriteToLog("Inspector ButtonAction", "PDF saved to " & saveResult)
                             End If
-                            analysisType = 18
+                            workingOnLine = 18
                             printWanted = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PrintWanted", "0")
                             If printWanted Then
                                 WriteToLog("Inspector ButtonAction", "Printing: " & saveResult)
@@ -231,12 +231,12 @@ On Error GoTo errHandler
                                 ' by the full path.
                                 Me.m_engine.YSSendMessageToModule("AutoPrint", "Print:" & saveResult)
                             End If
-                            analysisType = 20
+                            workingOnLine = 20
                             executeResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "ExecuteWanted", "0")
                             If executeResult Then
                                 GlobalShared.ExecuteProgram(saveResult)
                             End If
-                            analysisType = 22
+                            workingOnLine = 22
                             If saveResult <> "" Then
                                 'Perform Post Processing actions
                                 postProcessResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PostProcess", GlobalShared.m_optPostProcessing_unread)
@@ -301,7 +301,7 @@ On Error GoTo errHandler
             olApp = Nothing
         Else
             'ButtonAction is being called from the explorer instance
-            analysisType = 200
+            workingOnLine = 200
             exceptionFolder = GetExceptionFolder()
             olApp = Me.m_engine.olApp
             olExp = olApp.ActiveExplorer
@@ -318,7 +318,7 @@ On Error GoTo errHandler
             ' of the selection, the lower indexes still to be visited keep pointing at the same
             ' items.
             For i = olSel.Count To 1 Step -1
-                analysisType = 202
+                workingOnLine = 202
                 ' Counts up while i counts down. With 5 selected, i = 5 shows 1 and i = 1 shows 5,
                 ' which equals Maximum.
                 m_frmProgress.ProgressBar1.Value = olSel.Count - i + 1
@@ -404,13 +404,13 @@ On Error GoTo errHandler
                         Else
                             SaveSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "UserSelectedSaveFolderAttachements", "")
                         End If
-                        analysisType = 204
+                        workingOnLine = 204
                         saveResult = m_saveManager.SaveEmailAsPDF(msg)
                         ' There is no warning box on this path. A failure shows only in the log,
                         ' the failure category and the move.
                         If saveResult = "" Then 'save failed
                             WriteToLog("Button Action", "Failed to save email from explorer selection: " & msg.Subject)
-                            analysisType = 206
+                            workingOnLine = 206
                             printCategory = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PrintFailureCategory", "(none)")
                             WriteToLog("YSItemEvent", "MarkEmailCategoryValue: " & printCategory)
                             If printCategory <> "" Then
@@ -430,14 +430,14 @@ On Error GoTo errHandler
                                     End If
                                 End If
                             End If
-                            analysisType = 210
+                            workingOnLine = 210
                             m_saveManager.MoveTheEmail(msg, exceptionFolder)
                         Else
-                            analysisType = 212
+                            workingOnLine = 212
                             If My.Computer.FileSystem.FileExists(saveResult) Then
                                 If targetString <> "" Then
                                     'if prev process was prompt to save, no need to tell them the file was saved
-                                    analysisType = 214
+                                    workingOnLine = 214
                                     suppressSaveSuccessResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "ExceptionSuppressSuccessWanted", "0")
                                     If suppressSaveSuccessResult = 0 Then
                                         chkState = CheckState.Indeterminate
@@ -459,7 +459,7 @@ On Error GoTo errHandler
                                     WriteToLog("ButtonAction", "Successfully saved incoming email: " & msg.Subject)
                                     WriteToLog("ButtonAction", "PDF saved to " & saveResult)
                                 End If
-                                analysisType = 216
+                                workingOnLine = 216
                                 printWanted = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PrintWanted", "0")
 
 
@@ -467,12 +467,12 @@ On Error GoTo errHandler
                                     WriteToLog("ButtonAction", "Printing: " & saveResult)
                                     Me.m_engine.YSSendMessageToModule("AutoPrint", "Print:" & saveResult)
                                 End If
-                                analysisType = 218
+                                workingOnLine = 218
                                 executeResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "ExecuteWanted", "0")
                                 If executeResult Then
                                     GlobalShared.ExecuteProgram(saveResult)
                                 End If
-                                analysisType = 220
+                                workingOnLine = 220
                                 If saveResult <> "" Then
                                     'Perform Post Processing actions
                                     postProcessResult = GetSetting(CYSUtil.YSUtil_GetAppTitle(), m_section, "PostProcess", GlobalShared.m_optPostProcessing_unread)
@@ -516,7 +516,7 @@ On Error GoTo errHandler
                                 End If
                             End If
                         End If
-                        analysisType = 222
+                        workingOnLine = 222
                         ' msg and olItem are the same object cast differently. Each is handed to
                         ' YSUtil_DestroyComObject and dropped before the next item is fetched.
                         CYSUtil.YSUtil_DestroyComObject(msg)
@@ -548,11 +548,11 @@ errHandler:
         'set status to ready here because we had an error
         Me.m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
         ' A failed delete clears the flag it set, and the save manager quits its Word.
-        If postProcessResult = GlobalShared.m_optPostProcessing_delete AndAlso (analysisType = 22 OrElse analysisType = 220) Then SaveSetting(CYSUtil.YSUtil_GetAppTitle(), CYSUtil.YSUtil_GetAppTitle(), "YPTemporarilyDisabled", False)
+        If postProcessResult = GlobalShared.m_optPostProcessing_delete AndAlso (workingOnLine = 22 OrElse workingOnLine = 220) Then SaveSetting(CYSUtil.YSUtil_GetAppTitle(), CYSUtil.YSUtil_GetAppTitle(), "YPTemporarilyDisabled", False)
         If m_saveManager IsNot Nothing Then m_saveManager.Dispose()
 
-        ' Despite the wording, the number shown is the analysisType step marker.
-        CYSUtil.YSUtil_MsgBox("Error occurred at line " & analysisType & ".  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SaveAsPDF.ButtonAction")
+        ' The number shown is the workingOnLine step marker, not a source line.
+        CYSUtil.YSUtil_MsgBox("Error occurred at line " & workingOnLine & ".  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "SaveAsPDF.ButtonAction")
 
         ' Closes the progress form if either path had created it.
         If m_frmProgress IsNot Nothing Then m_frmProgress.Close()

@@ -15,7 +15,7 @@ Partial Public Class CSaveAsPDF
 		Dim objFolder As Microsoft.Office.Interop.Outlook.MAPIFolder
 		Dim sPath As String
 		Dim sEntryId As String
-		Dim sStatoreId As String
+		Dim sStoreId As String
 		Dim dLine As Integer
 		Dim sUser As String
 
@@ -72,7 +72,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -82,7 +82,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -212,7 +212,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -222,7 +222,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -439,7 +439,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -449,7 +449,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -578,7 +578,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -588,7 +588,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -714,7 +714,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -724,7 +724,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -745,7 +745,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -755,7 +755,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -787,7 +787,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -797,7 +797,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -830,7 +830,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -840,7 +840,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -874,7 +874,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -884,7 +884,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -917,7 +917,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -927,7 +927,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -1055,7 +1055,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -1065,7 +1065,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -1194,7 +1194,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -1204,7 +1204,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -1338,7 +1338,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -1348,7 +1348,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -1481,7 +1481,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -1491,7 +1491,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -1624,7 +1624,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -1634,7 +1634,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -1771,7 +1771,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -1781,7 +1781,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 
@@ -1805,7 +1805,7 @@ Partial Public Class CSaveAsPDF
 				sEntryId = objFolder.EntryID
 
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 
 				dLine = 16
 
@@ -1819,7 +1819,7 @@ Partial Public Class CSaveAsPDF
 						"FolderEntryId0", sEntryId)
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
@@ -1949,7 +1949,7 @@ Partial Public Class CSaveAsPDF
 				dLine = 12
 				sEntryId = objFolder.EntryID
 				dLine = 14
-				sStatoreId = objFolder.StoreID
+				sStoreId = objFolder.StoreID
 				dLine = 16
 
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
@@ -1959,7 +1959,7 @@ Partial Public Class CSaveAsPDF
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderEntryId0", sEntryId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
-						"FolderStoreId0", sStatoreId)
+						"FolderStoreId0", sStoreId)
 				SaveSetting(YSUtil_GetAppTitle, m_section, _
 						"FolderFullPath0", objFolder.FolderPath)
 

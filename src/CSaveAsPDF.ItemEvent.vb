@@ -31,20 +31,19 @@ Partial Public Class CSaveAsPDF
     ''' Error, or as an unsupported type.
     ''' </summary>
     Private Function YSItemEvent(ByRef EventSelector As ElnetoInterfaceEngine.EventSelectors.EventSelectorType, ByRef item As Object, ByRef Cancel As Boolean, ByRef folderEntryId As String, ByRef folderStoreId As String) As Integer Implements IModuleAPI.YSItemEvent
-        Dim force As Integer, runProcess As Integer, runThis As Boolean
+        Dim automaticMode As Integer, saveAll As Integer, runThis As Boolean
         Dim mailitem As Outlook.MailItem, pdffilename As String, saveM As CSaveManager, movetofolder As Outlook.Folder, optieprint As Integer
         Dim optieexecute As Integer, optiepostproc As Integer
         ' Progress marker shown in the error message; it steps 1 to 22 by twos and is not a source
         ' line number.
         Dim workingOnLine As Integer = 0
-        Dim toS As String
-        Dim codeStack As String
+        Dim itemType As String
         Dim wasUnread As Boolean
         On Error GoTo EH
-        toS = OutlookTypeName(item)
+        itemType = OutlookTypeName(item)
         Dim YSDocId As System.Guid
         If EventSelector = EventSelectorType.evNewItemArrived Then
-            If (toS = "MailItem") Then
+            If (itemType = "MailItem") Then
                 workingOnLine = 1
                 ' The id is an MD5 of section, folder, subject, received time and entry id, turned
                 ' into a GUID. The same mail in the same folder always gets the same id, so queue
@@ -57,9 +56,9 @@ Partial Public Class CSaveAsPDF
                 ' Other item types have no received time in the hash, are reported as an error and
                 ' are never saved.
                 YSDocId = YSUtil_GetMD5FromStringConvertToGUID(m_section + folderEntryId + item.subject + item.EntryId)
-                WriteToLog("YSItemEvent", "Not Support type: " & toS)
+                WriteToLog("YSItemEvent", "Not Support type: " & itemType)
                 m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Processing; " & YSDocId.ToString())
-                m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Error; " & YSDocId.ToString() & "; Not Support type: " & toS)
+                m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Error; " & YSDocId.ToString() & "; Not Support type: " & itemType)
                 m_engine.YSSendMessageToModule("EngineQueue", "SaveAsPDF; Status:Ready")
                 Exit Function
             End If
@@ -69,11 +68,11 @@ Partial Public Class CSaveAsPDF
 
             ' The setting comes back as a string and is converted to Integer; "0" means off and
             ' any other number means on. A non-numeric value raises and ends in EH.
-            force = GetSetting(YSUtil_GetAppTitle, m_section, "AutomaticMode", "0")
-            If force Then
+            automaticMode = GetSetting(YSUtil_GetAppTitle, m_section, "AutomaticMode", "0")
+            If automaticMode Then
                 workingOnLine = 4
-                runProcess = GetSetting(YSUtil_GetAppTitle, m_section, "SaveAll", "0")
-                If runProcess Then
+                saveAll = GetSetting(YSUtil_GetAppTitle, m_section, "SaveAll", "0")
+                If saveAll Then
                     runThis = True
                 Else
                     ' The filter decides only when SaveAll is off.
@@ -221,8 +220,7 @@ EH:
         If workingOnLine = 16 Then SaveSetting(YSUtil_GetAppTitle, YSUtil_GetAppTitle, "YPTemporarilyDisabled", False)
         If saveM IsNot Nothing Then saveM.Dispose()
 
-        codeStack = "Error occurred at line " & workingOnLine & ".  Reason:" & Err.Description
-        YSUtil_MsgBox(codeStack, MsgBoxStyle.OkOnly, "SaveAsPDF.YSItemEvent")
+        YSUtil_MsgBox("Error occurred at line " & workingOnLine & ".  Reason:" & Err.Description, MsgBoxStyle.OkOnly, "SaveAsPDF.YSItemEvent")
     End Function
     ''' <summary>
     ''' Returns Nothing unless ExceptionMoveWanted is nonzero and a folder entry id is stored; the
@@ -329,15 +327,15 @@ EH:
     ''' taken.
     ''' </summary>
     Private Sub DoWordStartUp()
-        Dim GetUserSettings As WordSettting
-        GetUserSettings = New WordSettting
+        Dim wordSettings As WordSettting
+        wordSettings = New WordSettting
         Try
-            GetUserSettings.GetUserWordSettings()
-            m_WordSetting.wordAppAutomationSecurity = GetUserSettings.WordOptions.wordAppAutomationSecurity
-            m_WordSetting.wordAppDisplayAlerts = GetUserSettings.WordOptions.wordAppDisplayAlerts
-            m_WordSetting.wordAppOptionsCheckSpellingAsYouType = GetUserSettings.WordOptions.wordAppOptionsCheckSpellingAsYouType
-            m_WordSetting.wordAppOptionsCheckGrammarAsYouType = GetUserSettings.WordOptions.wordAppOptionsCheckGrammarAsYouType
-            m_WordSetting.wordAppOptionsCheckGrammarWithSpelling = GetUserSettings.WordOptions.wordAppOptionsCheckGrammarWithSpelling
+            wordSettings.GetUserWordSettings()
+            m_WordSetting.wordAppAutomationSecurity = wordSettings.WordOptions.wordAppAutomationSecurity
+            m_WordSetting.wordAppDisplayAlerts = wordSettings.WordOptions.wordAppDisplayAlerts
+            m_WordSetting.wordAppOptionsCheckSpellingAsYouType = wordSettings.WordOptions.wordAppOptionsCheckSpellingAsYouType
+            m_WordSetting.wordAppOptionsCheckGrammarAsYouType = wordSettings.WordOptions.wordAppOptionsCheckGrammarAsYouType
+            m_WordSetting.wordAppOptionsCheckGrammarWithSpelling = wordSettings.WordOptions.wordAppOptionsCheckGrammarWithSpelling
         Catch ex As Exception
             YSUtil_MsgBox("Error occurred.  Reason: " & ex.Message, MsgBoxStyle.OkOnly, "SaveAsPDF.DoPDFWork_1")
         End Try

@@ -85,9 +85,9 @@ errHandler:
     Private Function YSShutdown() As Integer Implements IModuleAPI.YSShutdown
         On Error GoTo errHandler
 
-        Dim m_util As MAPIUtils = CreateObject("SSOutlook.SSMAPIUtils")
-        m_util.Cleanup()
-        m_util = Nothing
+        Dim mapiUtil As MAPIUtils = CreateObject("SSOutlook.SSMAPIUtils")
+        mapiUtil.Cleanup()
+        mapiUtil = Nothing
 
         Dim log As New CLog
         log.SaveMessage(m_section, "Shutdown", "SaveAsPDF is stopping", False)

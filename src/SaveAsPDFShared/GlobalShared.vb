@@ -77,7 +77,7 @@ Module GlobalShared
     Public Const m_prefDOSManualOption As String = "DOSManualOption"
     Public Const m_prefDOSSelectedOption As String = "DOSSelectedOption"
 
-    Public Const m_oldOldHotkeyKeystroke As String = "OldHotkeyKeystroke"
+    Public Const m_prefOldHotkeyKeystroke As String = "OldHotkeyKeystroke"
 
     Public Const m_msgRefreshButton As String = "RefreshButton"
     Public Const m_msgRefreshHotkey As String = "RefreshHotkey"
@@ -108,24 +108,24 @@ Module GlobalShared
         On Error Resume Next
         Dim result As String
         result = newDir
-        Dim retval As String
-        Dim length As Integer
-        Dim removeColon As Boolean
+        Dim invalidChars As String
+        Dim position As Integer
+        Dim restoreColon As Boolean
 
-        length = 1
-        removeColon = False
+        position = 1
+        restoreColon = False
         ' Remember a drive colon at position 2 before all colons are replaced below, e.g. "C:\a:b"
         ' ends as "C:\a-b".
         If (Mid(result, 2, 1) = ":") Then
-            removeColon = True
+            restoreColon = True
         End If
 
         ' Besides the characters Windows rejects, '#' and '/' are replaced too, so "a/b" becomes
         ' "a-b" rather than a subfolder.
-        retval = "#/:*?<>|" & Chr(34)
-        While length <= Len(retval)
-            result = Replace(result, Mid(retval, length, 1), replacementChar, 1, -1, CompareMethod.Binary)
-            length = length + 1
+        invalidChars = "#/:*?<>|" & Chr(34)
+        While position <= Len(invalidChars)
+            result = Replace(result, Mid(invalidChars, position, 1), replacementChar, 1, -1, CompareMethod.Binary)
+            position = position + 1
         End While
 
         For Each c As Char In System.IO.Path.GetInvalidPathChars()
@@ -137,7 +137,7 @@ Module GlobalShared
 
         result = Left(result, 1) & Mid(result, 2).Replace("\\", "\")
 
-        If removeColon Then
+        If restoreColon Then
             ' Writes the colon back over its replacement; this lines up only while every
             ' replacement is one character long, as the default is.
             Mid(result, 2, 1) = ":"
