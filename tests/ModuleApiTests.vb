@@ -2,11 +2,11 @@ Imports ElnetoInterfaceEngine
 Imports SaveAsPDF.SaveAsPDFShared
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-' One test a job, each through the engine stand-in as the program joins the module.
-Public Class JobTests
+' One test for each call that the engine makes on the module, through the engine stand-in.
+Public Class ModuleApiTests
 
     <Fact>
-    Public Sub J1_EngineCreatesTheModuleByItsProgIdAndReadsItsIdentity()
+    Public Sub EngineCreatesTheModuleByItsProgIdAndReadsItsIdentity()
         Using h As New Harness
             Assert.Equal("47", h.AddIn.Key)
             Assert.Equal("SaveAsPDF", h.AddIn.RegistryName)
@@ -17,7 +17,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J2_StartupKeepsTheFirstEngineWritesTheAddInIdAndReadsTheWordOptions()
+    Public Sub StartupKeepsTheFirstEngineWritesTheAddInIdAndReadsTheWordOptions()
         GlobalShared.m_WordSetting = New GlobalShared.WordStartup()
         Using h As New Harness
             Assert.Equal("47", h.Setting("AddInId"))
@@ -39,7 +39,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J3_ExplorerOpenWritesDefaultsAddsTheButtonAndSubscribesInAutomaticMode()
+    Public Sub ExplorerOpenWritesDefaultsAddsTheButtonAndSubscribesInAutomaticMode()
         Using h As New Harness
             h.Engine.OpenExplorer(New Outlook.Explorer With {.Selection = New Outlook.Selection(h.Inbox.Items)})
             Assert.Equal("1", h.Setting("FolderCount"))
@@ -57,7 +57,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J4_InspectorButtonIsAddedForSentMailAndMeetingsOnly()
+    Public Sub InspectorButtonIsAddedForSentMailAndMeetingsOnly()
         For Each mail In {"Other/draft.eml", "report.eml", "Other/meeting.eml"}
             Using h As New Harness
                 h.OpenExplorer()
@@ -69,7 +69,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J5_J10_ExplorerButtonSavesEachSelectedMailWithProgressFormAndSuccessBox()
+    Public Sub ExplorerButtonSavesEachSelectedMailWithProgressFormAndSuccessBox()
         Using h As New Harness
             h.AddMail("invoice.eml")
             h.AddMail("report.eml")
@@ -93,7 +93,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J6_InspectorButtonSavesTheOpenMail()
+    Public Sub InspectorButtonSavesTheOpenMail()
         Using h As New Harness
             h.AddMail("invoice.eml")
             Dim report As Outlook.MailItem = h.AddMail("report.eml")
@@ -116,7 +116,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J7_NewMailInAutomaticModeIsSavedAndReportedToTheQueue()
+    Public Sub NewMailInAutomaticModeIsSavedAndReportedToTheQueue()
         Using h As New Harness
             h.OpenExplorerInAutomaticMode("PostProcess", "0")
             Dim mail As Outlook.MailItem = h.AddMail("report.eml")
@@ -137,14 +137,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J8_SendMessageAnswersNoError()
+    Public Sub SendMessageAnswersNoError()
         Using h As New Harness
             Assert.Equal("noerror", h.Engine.YSSendMessageToModule("SaveAsPDF", "RefreshButton"))
         End Using
     End Sub
 
     <Fact>
-    Public Sub J9_ShutdownLogsTheStopAndReleasesTheEngine()
+    Public Sub ShutdownLogsTheStopAndReleasesTheEngine()
         Using h As New Harness
             Dim before As Integer = If(File.Exists(Harness.LogFile), File.ReadAllLines(Harness.LogFile).Length, 0)
 
